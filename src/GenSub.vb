@@ -187,7 +187,7 @@ Module GenSub
     End Function
 
     'Create HTML segment for a pre-requisite issue
-    Private Sub CreatePreRequiteLogSection(curBit As String, curPreReq As String)
+    Public Sub CreatePreRequiteLogSection(curBit As String, curPreReq As String)
         Dim curBitText As String = "32 Bit"
         If curBit = PLATFORM_64BIT Then
             curBitText = "64 Bit"
@@ -223,7 +223,7 @@ Module GenSub
         'GUID For Max 2017
 
         If CurFlavor = MAX_ENT Then
-            ' An empty 32 bit GUID makes SeekProductCode32 report found and GetMaxInstDirFromGUID
+            ' An empty 32 bit GUID makes SeekProductCode32 report not found and GetMaxInstDirFromGUID
             ' leave InstDirx64 unchanged.
             GUIDx86 = ""
             GUIDx64 = "{52B37EC7-D836-0410-0264-3C24BCED2010}"
@@ -253,7 +253,7 @@ Module GenSub
     Public Function SeekProductCode32(cGUID As String) As Boolean
         Dim strRegPath As String = "SOFTWARE\Wow6432Node\Microsoft\Windows\CurrentVersion\Uninstall\" & cGUID
         Dim strRegPath2 As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\" & cGUID
-        Dim foundit As Boolean = True
+        Dim foundit As Boolean = cGUID <> ""
 
         'If we are given an empty GUID it means we shouldnt be running this 32 bit installer
         If cGUID <> "" Then

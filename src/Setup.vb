@@ -20,6 +20,7 @@ Public Class Setup
     Private MainColor As String
     Private MaxExename As String
     Private BrowseFolderDesc As String = "Select folder to extract patches for deployment"
+    Private InstallRan As Boolean
 
     'setup flow #1 - startup (Setup_Load)
     '--> setupboot
@@ -81,6 +82,7 @@ Public Class Setup
                     StartInstallation()
                 End If
             Else
+                GenSub.CloseUserLog()
                 End
             End If
         Else
@@ -120,6 +122,7 @@ Public Class Setup
 
         If Instx64 Then
             If Not GenSub.CheckPreRequisite(SetupPreReq, GenSub.InstDirx64, "x64", False, MaxExename) Then
+                GenSub.CreatePreRequiteLogSection("x64", SetupPreReq)
                 'localized error message (selects on setup flavor)
                 curErrorMessage = GetLocalizedErrorsOnly("5") + vbCrLf
                 If GenSub.SetupFlavor = "MAXDES" Then
@@ -399,6 +402,7 @@ Public Class Setup
 
         ' The user log is closed before the Finish state is shown.
         GenSub.CloseUserLog()
+        InstallRan = True
 
         'if setup supports installation end, else close popup
         If ShowFinish = False Then
@@ -517,13 +521,13 @@ Public Class Setup
     End Sub
 
     Private Sub butCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butCancel.Click
-        ' The message depends only on ShowFinish, not on whether installation actually ran.
-        If Not ShowFinish Then
+        ' After an installation the user log is already closed.
+        If Not InstallRan Then
             GenSub.LogDebug("User cancelled installation")
+            GenSub.CloseUserLog()
         Else
             GenSub.LogDebug("User finished installation")
         End If
-        GenSub.CloseUserLog()
         End
     End Sub
 
