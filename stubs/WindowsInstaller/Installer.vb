@@ -5,10 +5,9 @@
 Public Class Installer
     Public Function SummaryInformation(packagePath As String) As SummaryInfo
         Using root = OpenMcdf.RootStorage.OpenRead(packagePath)
-            Using stream = root.OpenStream(ChrW(5) & "SummaryInformation")
-                Dim data(CInt(stream.Length) - 1) As Byte
-                stream.Read(data, 0, data.Length)
-                Return New SummaryInfo(data)
+            Using stream = root.OpenStream(ChrW(5) & "SummaryInformation"), data As New MemoryStream()
+                stream.CopyTo(data)
+                Return New SummaryInfo(data.ToArray())
             End Using
         End Using
     End Function
@@ -38,8 +37,6 @@ Public Class SummaryInfo
                             Return BitConverter.ToInt32(Data, value + 4)
                         Case 30 ' VT_LPSTR: byte count with the closing zero, then the text
                             Return Text.Encoding.Default.GetString(Data, value + 8, BitConverter.ToInt32(Data, value + 4)).TrimEnd(ChrW(0))
-                        Case 64 ' VT_FILETIME
-                            Return Date.FromFileTimeUtc(BitConverter.ToInt64(Data, value + 4))
                     End Select
                 End If
             Next
