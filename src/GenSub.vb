@@ -121,9 +121,9 @@ Module GenSub
         msiInst = CreateObject("WindowsInstaller.Installer")
         Dim msiDb As Object = msiInst.SummaryInformation(mspPath)
 
-        ' Summary property 2 is returned as the key name CheckPatchInstalled looks up; the package
-        ' must be a readable Windows Installer file.
-        ReadPatchCode = msiDb.Property(2)
+        ' Summary property 9 (Revision Number) starts with the patch code, the key name
+        ' CheckPatchInstalled looks up; the package must be a readable Windows Installer file.
+        ReadPatchCode = Left(msiDb.Property(9), 38)
     End Function
 
     Public Function CheckPreRequisite(curPreReq As String, curInstDir As String, curBit As String, low As Boolean, maxName As String) As Boolean
@@ -165,20 +165,23 @@ Module GenSub
 
         ' An empty string in maxName gives the path cDir & "\", which fails the File.Exists check
         ' above.
-        Dim MaxVersion As String = FileVersionInfo.GetVersionInfo(filepath).FileVersion
+        Dim MaxInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(filepath)
+        Dim MaxVersion As String = MaxInfo.FileVersion
+        'Versions are compared number by number
+        Dim MaxNumbers As New Version(MaxInfo.FileMajorPart, MaxInfo.FileMinorPart, MaxInfo.FileBuildPart, MaxInfo.FilePrivatePart)
 
         'Set current product version to global var
         CurrentVersion = MaxVersion
 
         'Check if we just want a lower version
         If low = True Then
-            If MaxVersion < minVer Then
+            If MaxNumbers < New Version(minVer) Then
                 Check3dsMaxVersion = True
             Else
                 Check3dsMaxVersion = False
             End If
         Else
-            If MaxVersion >= minVer Then
+            If MaxNumbers >= New Version(minVer) Then
                 Check3dsMaxVersion = True
             Else
                 Check3dsMaxVersion = False
@@ -294,15 +297,8 @@ Module GenSub
 
     'Identify if OS is 64 bit
     Public Function GetSystemOS() As Boolean
-        GetSystemOS = False
-        ' Pointer size follows the running process, so a 32 bit process on 64 bit Windows returns
-        ' False.
-        Select Case IntPtr.Size
-            Case 4
-                GetSystemOS = False 'x86
-            Case 8
-                GetSystemOS = True 'x64
-        End Select
+        ' The system's own bitness, also for a 32 bit process on 64 bit Windows
+        GetSystemOS = Environment.Is64BitOperatingSystem
     End Function
 
 #Region " Logging Section "

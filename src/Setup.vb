@@ -154,10 +154,10 @@ Public Class Setup
 
             If MsgBox(ErrorMessageArray(0), MsgBoxStyle.YesNo, ErrorMessageArray(1)) = MsgBoxResult.Yes Then
                 Try
-                    ' The same message 7 or 8 text shown to the user is what gets started on Yes,
-                    ' so it must be something Process.Start can open. Any failure is ignored and
-                    ' setup still stops.
-                    Process.Start(curErrorMessage)
+                    ' The same message 7 or 8 text shown to the user, without its line break, is
+                    ' what gets started on Yes, so it must be something Process.Start can open. Any
+                    ' failure is ignored and setup still stops.
+                    Process.Start(curErrorMessage.TrimEnd())
                 Catch ex As Exception
 
                 End Try

@@ -1,6 +1,6 @@
 ''' <summary>One test a job of shared/jobs.md, then the rules and branches that the jobs rest on.</summary>
 Public Class JobTests
-    ''' <summary>fix1.msp's patch code: property 2 of its summary information.</summary>
+    ''' <summary>fix1.msp's patch code: the start of property 9 of its summary information.</summary>
     Private Const Fix1PatchCode As String = "{6A3F8E21-4C0B-4D1E-9B7A-2F5C8D9E0A11}"
 
     <Fact>
@@ -103,6 +103,7 @@ Public Class JobTests
         Make()
         Assert.True(GenSub.CheckPreRequisite("19.0", Output, "x64", False, "none.exe;3dsmax.exe"))
         Assert.False(GenSub.CheckPreRequisite("19.5", Output, "x64", False, "3dsmax.exe"))
+        Assert.True(GenSub.CheckPreRequisite("9.0", Output, "x64", False, "3dsmax.exe") And GenSub.CheckPreRequisite("100.0", Output, "x64", True, "3dsmax.exe"))
         Assert.False(GenSub.CheckPreRequisite("1.0", Output, "x64", False, "none.exe"))
         Assert.True(GenSub.CheckPreRequisite("20.0", Output, "x64", True, "3dsmax.exe"))
         Assert.False(GenSub.CheckPreRequisite("19.0", Output, "x64", True, "3dsmax.exe"))
