@@ -121,11 +121,11 @@ Public Class Setup
         HackUninstallGuid()
 
         If Instx64 Then
-            If Not GenSub.CheckPreRequisite(SetupPreReq, GenSub.InstDirx64, "x64", False, MaxExename) Then
-                GenSub.CreatePreRequiteLogSection("x64", SetupPreReq)
+            If Not GenSub.CheckPreRequisite(SetupPreReq, GenSub.InstDirx64, GenSub.PLATFORM_64BIT, False, MaxExename) Then
+                GenSub.CreatePreRequiteLogSection(GenSub.PLATFORM_64BIT, SetupPreReq)
                 'localized error message (selects on setup flavor)
                 curErrorMessage = GetLocalizedErrorsOnly("5") + vbCrLf
-                If GenSub.SetupFlavor = "MAXDES" Then
+                If GenSub.SetupFlavor = GenSub.MAX_DES Then
                     ErrorMessage = ErrorMessage + "Autodesk 3ds Max Design " + curErrorMessage
                 Else
                     ErrorMessage = ErrorMessage + "Autodesk 3ds Max " + curErrorMessage
@@ -141,7 +141,7 @@ Public Class Setup
             ErrorMessage = ErrorMessage + GetLocalizedErrorsOnly("6") + vbCrLf + vbCrLf
 
             'localized error message (selects on setup flavor)
-            If GenSub.SetupFlavor = "MAXDES" Then
+            If GenSub.SetupFlavor = GenSub.MAX_DES Then
                 curErrorMessage = GetLocalizedErrorsOnly("8") + vbCrLf
             Else
                 curErrorMessage = GetLocalizedErrorsOnly("7") + vbCrLf
@@ -315,10 +315,10 @@ Public Class Setup
         GenSub.LogDebug("No " + GenSub.SetupFlavor + " found on machine. Checking for other Flavor")
 
         'if no desired flavor is installed. Check for a different flavor installation to notify user
-        If GenSub.SetupFlavor = "3DSMAX" Then
-            NewFlavor = "MAXDES"
+        If GenSub.SetupFlavor = GenSub.MAX_ENT Then
+            NewFlavor = GenSub.MAX_DES
         Else
-            NewFlavor = "3DSMAX"
+            NewFlavor = GenSub.MAX_ENT
         End If
 
         GenSub.GetGUIDFromLanguageCode(NewFlavor)
@@ -334,7 +334,7 @@ Public Class Setup
 
         ' Either bitness of the other flavor counts as installed.
         If UISkip(0) Or UISkip(1) Then
-            If NewFlavor = "3DSMAX" Then
+            If NewFlavor = GenSub.MAX_ENT Then
                 ErrorMessages = GetLocalizedErrors("2")
                 GenSub.LogDebug("User has Max installed but running Design package")
                 GenSub.LogMaxNotFound(ErrorMessages(0))
@@ -345,7 +345,7 @@ Public Class Setup
             End If
         Else
             GenSub.LogDebug("No Max/MaxDesign installation on user machine")
-            If GenSub.SetupFlavor = "3DSMAX" Then
+            If GenSub.SetupFlavor = GenSub.MAX_ENT Then
                 ' These log lines are fixed English. The dialog uses localized message 0.
                 GenSub.LogMaxNotFound("Autodesk 3ds Max must be installed before running this package.")
             Else
@@ -398,7 +398,7 @@ Public Class Setup
         ' blocks.
         Application.DoEvents()
 
-        InstallCurrentBit("x64", GenSub.InstDirx64)
+        InstallCurrentBit(GenSub.PLATFORM_64BIT, GenSub.InstDirx64)
 
         ' The user log is closed before the Finish state is shown.
         GenSub.CloseUserLog()
@@ -587,7 +587,7 @@ Public Class Setup
         UserPath = GetSavePath()
 
         If Not UserPath = "" Then
-            ExtractPatch(UserPath, "x64")
+            ExtractPatch(UserPath, GenSub.PLATFORM_64BIT)
             ' Disabled after one extraction. Cancelling the folder dialog leaves it usable.
             butDeployment.Enabled = False
         End If
