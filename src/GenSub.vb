@@ -190,7 +190,7 @@ Module GenSub
     End Function
 
     'Create HTML segment for a pre-requisite issue
-    Public Sub CreatePreRequiteLogSection(curBit As String, curPreReq As String)
+    Public Sub CreatePreRequisiteLogSection(curBit As String, curPreReq As String)
         Dim curBitText As String = "32 Bit"
         If curBit = PLATFORM_64BIT Then
             curBitText = "64 Bit"

@@ -29,7 +29,7 @@ Partial Class Setup
         Me.lblName = New System.Windows.Forms.Label()
         Me.butDeployment = New System.Windows.Forms.Button()
         Me.fbdBrowse = New System.Windows.Forms.FolderBrowserDialog()
-        Me.Label1 = New System.Windows.Forms.Label()
+        Me.lblProgress = New System.Windows.Forms.Label()
         Me.SuspendLayout()
         '
         'butCancel
@@ -85,16 +85,16 @@ Partial Class Setup
         Me.butDeployment.Text = "Deploy"
         Me.butDeployment.UseVisualStyleBackColor = True
         '
-        'Label1
+        'lblProgress
         '
-        Me.Label1.AutoSize = True
-        Me.Label1.BackColor = System.Drawing.Color.Transparent
-        Me.Label1.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.Label1.Location = New System.Drawing.Point(403, 460)
-        Me.Label1.Name = "Label1"
-        Me.Label1.Size = New System.Drawing.Size(55, 16)
-        Me.Label1.TabIndex = 8
-        Me.Label1.Text = "Label1"
+        Me.lblProgress.AutoSize = True
+        Me.lblProgress.BackColor = System.Drawing.Color.Transparent
+        Me.lblProgress.Font = New System.Drawing.Font("Microsoft Sans Serif", 9.75!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.lblProgress.Location = New System.Drawing.Point(403, 460)
+        Me.lblProgress.Name = "lblProgress"
+        Me.lblProgress.Size = New System.Drawing.Size(55, 16)
+        Me.lblProgress.TabIndex = 8
+        Me.lblProgress.Text = "Label1"
         '
         'Setup
         '
@@ -103,7 +103,7 @@ Partial Class Setup
         Me.AutoSize = True
         Me.BackColor = System.Drawing.SystemColors.Control
         Me.ClientSize = New System.Drawing.Size(860, 540)
-        Me.Controls.Add(Me.Label1)
+        Me.Controls.Add(Me.lblProgress)
         Me.Controls.Add(Me.lblName)
         Me.Controls.Add(Me.butDeployment)
         Me.Controls.Add(Me.butNext)
@@ -126,5 +126,5 @@ Partial Class Setup
     Friend WithEvents lblName As System.Windows.Forms.Label
     Friend WithEvents butDeployment As System.Windows.Forms.Button
     Friend WithEvents fbdBrowse As System.Windows.Forms.FolderBrowserDialog
-    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents lblProgress As System.Windows.Forms.Label
 End Class

@@ -103,12 +103,12 @@ Public Class Setup
         Dim GUIDList() = ProductGUID.Split(New [Char]() {";"})
 
         If GUIDList.Count() = 2 Then
-            GenSub.GetMaxInstDirFromGuid(GUIDList(0))
+            GenSub.GetMaxInstDirFromGUID(GUIDList(0))
             If String.IsNullOrEmpty(GenSub.InstDirx64) Then
-                GenSub.GetMaxInstDirFromGuid(GUIDList(1))
+                GenSub.GetMaxInstDirFromGUID(GUIDList(1))
             End If
         Else
-            GenSub.GetMaxInstDirFromGuid(GUIDList(0))
+            GenSub.GetMaxInstDirFromGUID(GUIDList(0))
         End If
     End Sub
 
@@ -122,7 +122,7 @@ Public Class Setup
 
         If Instx64 Then
             If Not GenSub.CheckPreRequisite(SetupPreReq, GenSub.InstDirx64, GenSub.PLATFORM_64BIT, False, MaxExename) Then
-                GenSub.CreatePreRequiteLogSection(GenSub.PLATFORM_64BIT, SetupPreReq)
+                GenSub.CreatePreRequisiteLogSection(GenSub.PLATFORM_64BIT, SetupPreReq)
                 'localized error message (selects on setup flavor)
                 curErrorMessage = GetLocalizedErrorsOnly("5") + vbCrLf
                 If GenSub.SetupFlavor = GenSub.MAX_DES Then
@@ -174,7 +174,7 @@ Public Class Setup
         Me.MaximumSize = New Size(860, 500)
 
         'clear text
-        Label1.Text = ""
+        lblProgress.Text = ""
 
         'set buttons to vanish for the first tick
         lblName.Visible = False
@@ -309,7 +309,7 @@ Public Class Setup
 
     Private Sub CurFlavorNotPresent()
         Dim NewFlavor As String
-        Dim UISkip(1) As Boolean
+        Dim OtherFlavorInstalled(1) As Boolean
         Dim ErrorMessages(1) As String
 
         GenSub.LogDebug("No " + GenSub.SetupFlavor + " found on machine. Checking for other Flavor")
@@ -323,17 +323,17 @@ Public Class Setup
 
         GenSub.GetGUIDFromLanguageCode(NewFlavor)
 
-        UISkip(0) = GenSub.SeekProductCode32(GenSub.GUIDx86)
-        UISkip(1) = GenSub.SeekProductCode64(GenSub.GUIDx64)
+        OtherFlavorInstalled(0) = GenSub.SeekProductCode32(GenSub.GUIDx86)
+        OtherFlavorInstalled(1) = GenSub.SeekProductCode64(GenSub.GUIDx64)
 
         GenSub.LogDebug("Other Flavor (" + NewFlavor + ") 32bit product code = " + GenSub.GUIDx86)
         GenSub.LogDebug("Other Flavor (" + NewFlavor + ") 64bit product code = " + GenSub.GUIDx64)
 
-        GenSub.LogDebug("Other Flavor (" + NewFlavor + ") 32bit product installed = " & UISkip(0))
-        GenSub.LogDebug("Other Flavor (" + NewFlavor + ") 64bit product installed = " & UISkip(1))
+        GenSub.LogDebug("Other Flavor (" + NewFlavor + ") 32bit product installed = " & OtherFlavorInstalled(0))
+        GenSub.LogDebug("Other Flavor (" + NewFlavor + ") 64bit product installed = " & OtherFlavorInstalled(1))
 
         ' Either bitness of the other flavor counts as installed.
-        If UISkip(0) Or UISkip(1) Then
+        If OtherFlavorInstalled(0) Or OtherFlavorInstalled(1) Then
             If NewFlavor = GenSub.MAX_ENT Then
                 ErrorMessages = GetLocalizedErrors("2")
                 GenSub.LogDebug("User has Max installed but running Design package")
@@ -408,7 +408,7 @@ Public Class Setup
         If ShowFinish = False Then
             End
         Else
-            Label1.Visible = False
+            lblProgress.Visible = False
             prgData.Visible = False
 
             butCancel.Text = "Finish"
@@ -422,7 +422,7 @@ Public Class Setup
         Dim bldelement As XmlElement
         Dim bldnode As XmlNode
         Dim bldarray(6) As String
-        Dim SilentState, PreffState As Boolean
+        Dim SilentState, InstallFix As Boolean
 
         GenSub.LogDebug("Installing " + curBit + " fixes")
 
@@ -436,7 +436,7 @@ Public Class Setup
         For Each bldnode In buildlist
             If Not bldnode.NodeType = XmlNodeType.Comment Then
                 SilentState = False
-                PreffState = True
+                InstallFix = True
 
                 bldelement = bldnode
                 bldarray(0) = bldelement.GetAttribute("File")
@@ -460,34 +460,34 @@ Public Class Setup
 
                 'check required field
                 If Not bldarray(2) = "" Then
-                    PreffState = GenSub.CheckPreRequisite(bldarray(2), curInstDir, curBit, False, MaxExename)
-                    GenSub.LogDebug("PreRequisite check = " & PreffState)
+                    InstallFix = GenSub.CheckPreRequisite(bldarray(2), curInstDir, curBit, False, MaxExename)
+                    GenSub.LogDebug("PreRequisite check = " & InstallFix)
                 End If
 
                 'check the low prerequisite only if the prerequisite passed
-                If PreffState And Not (bldarray(3) = "") Then
-                    PreffState = GenSub.CheckPreRequisite(bldarray(3), curInstDir, curBit, True, MaxExename)
-                    GenSub.LogDebug("PreRequisiteLow check = " & PreffState)
+                If InstallFix And Not (bldarray(3) = "") Then
+                    InstallFix = GenSub.CheckPreRequisite(bldarray(3), curInstDir, curBit, True, MaxExename)
+                    GenSub.LogDebug("PreRequisiteLow check = " & InstallFix)
                 End If
 
                 'check to reinstall any patch
                 'if skipinstalled = false we wanted not to check and reinstall it
-                If PreffState And Not bldarray(4) = "" Then
+                If InstallFix And Not bldarray(4) = "" Then
                     If bldarray(4) = True Then
                         'if patch found installed we dont want to reinstall it
-                        PreffState = Not GenSub.CheckPatchInstalled(bldarray(0))
-                        GenSub.LogDebug("SkipInstalled check = " & PreffState)
+                        InstallFix = Not GenSub.CheckPatchInstalled(bldarray(0))
+                        GenSub.LogDebug("SkipInstalled check = " & InstallFix)
                     End If
                 End If
 
                 'add progress in interface and fix installation
-                If PreffState Then
-                    Label1.Text = bldarray(5)
-                    ' Label1 auto-sizes, so its width is only correct after Text is set above. For
+                If InstallFix Then
+                    lblProgress.Text = bldarray(5)
+                    ' lblProgress auto-sizes, so its width is only correct after Text is set above. For
                     ' example, 860 / 2 - 55 / 2 = 402.5, which Integer assignment rounds to even,
                     ' giving 402.
-                    Label1.Left = Width / 2 - (Label1.Width / 2)
-                    Label1.ForeColor = System.Drawing.ColorTranslator.FromHtml(bldarray(6))
+                    lblProgress.Left = Width / 2 - (lblProgress.Width / 2)
+                    lblProgress.ForeColor = System.Drawing.ColorTranslator.FromHtml(bldarray(6))
                     Application.DoEvents()
 
                     ' Only "YES" in any case runs silently. Any other value, including empty, is
