@@ -166,12 +166,11 @@ Module GenSub
         ' An empty string in maxName gives the path cDir & "\", which fails the File.Exists check
         ' above.
         Dim MaxInfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(filepath)
-        Dim MaxVersion As String = MaxInfo.FileVersion
         'Versions are compared number by number
         Dim MaxNumbers As New Version(MaxInfo.FileMajorPart, MaxInfo.FileMinorPart, MaxInfo.FileBuildPart, MaxInfo.FilePrivatePart)
 
         'Set current product version to global var
-        CurrentVersion = MaxVersion
+        CurrentVersion = MaxInfo.FileVersion
 
         'Check if we just want a lower version
         If low = True Then
@@ -334,7 +333,7 @@ Module GenSub
 
     Private Function GetCurTime() As String
         'Get the current time to log component transfer.  
-        GetCurTime = "" & Date.Now.TimeOfDay.Hours.ToString & ":" & Date.Now.TimeOfDay.Minutes.ToString & ":" & Date.Now.TimeOfDay.Seconds.ToString & " - "
+        GetCurTime = Date.Now.TimeOfDay.Hours.ToString & ":" & Date.Now.TimeOfDay.Minutes.ToString & ":" & Date.Now.TimeOfDay.Seconds.ToString & " - "
     End Function
 
     Public Sub LogDebug(PlainText As String)

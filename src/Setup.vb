@@ -357,7 +357,7 @@ Public Class Setup
         MsgBox(ErrorMessages(0), MsgBoxStyle.Critical, ErrorMessages(1))
     End Sub
 
-    Private Function GetLocalizedErrors(ByVal CurId As String) As Array
+    Private Function GetLocalizedErrors(ByVal CurId As String) As String()
         Dim ErrMsgArray(1) As String
         Dim MainXmlDoc As New XmlDocument()
         Dim distrib As XmlElement
@@ -532,8 +532,6 @@ Public Class Setup
     End Sub
 
     Private Sub FormatAllForm()
-        Dim Spacing As Integer
-        Spacing = Me.Height
         'formating button next
         butNext.Top = 505
         butNext.Left = 693
@@ -636,8 +634,7 @@ Public Class Setup
 
                         ' Only the file name part of File is kept, so patches from different
                         ' subfolders with the same name overwrite each other in the target folder.
-                        Dim savePath As String = GetMSPName(bldarray(0))
-                        savePath = UserPath + "\" + savePath
+                        Dim savePath As String = UserPath + "\" + GetMSPName(bldarray(0))
 
                         Dim stpPath As String = Windows.Forms.Application.StartupPath + "\" + bldarray(0)
 
@@ -659,16 +656,14 @@ Public Class Setup
     Private Function GetMSPName(ByVal curPath As String) As String
         'curpath is the path to extract the msp file
         Dim NameIndex As Integer
-        Dim MspName As String
 
         ' Splits on backslash only. For "x64\fix.msp", InStrRev gives 4, and Right of 11 - 4 = 7
         ' characters is "fix.msp". A name with no backslash is returned unchanged.
         NameIndex = InStrRev(curPath, "\")
         If Not NameIndex = 0 Then
-            MspName = Strings.Right(curPath, Len(curPath) - NameIndex)
+            GetMSPName = Strings.Right(curPath, Len(curPath) - NameIndex)
         Else
-            MspName = curPath
+            GetMSPName = curPath
         End If
-        GetMSPName = MspName
     End Function
 End Class
