@@ -233,8 +233,7 @@ Public Class Setup
         If Not SetupName = "" Then
             lblName.Text = SetupName
             lblName.Top = 10
-            ' Right-aligns the auto-sized name after its text is set. With width 860 and label 168
-            ' this gives 860 - 168 - 7 = 685.
+            ' Right-aligns the auto-sized name after its text is set.
             lblName.Left = Me.Width - lblName.Width - 7
             lblName.Visible = True
             lblName.ForeColor = System.Drawing.ColorTranslator.FromHtml(MainColor)
@@ -483,9 +482,7 @@ Public Class Setup
                 'add progress in interface and fix installation
                 If InstallFix Then
                     lblProgress.Text = bldarray(5)
-                    ' lblProgress auto-sizes, so its width is only correct after Text is set above. For
-                    ' example, 860 / 2 - 55 / 2 = 402.5, which Integer assignment rounds to even,
-                    ' giving 402.
+                    ' lblProgress auto-sizes, so its width is only correct after Text is set above.
                     lblProgress.Left = Width / 2 - (lblProgress.Width / 2)
                     lblProgress.ForeColor = System.Drawing.ColorTranslator.FromHtml(bldarray(6))
                     Application.DoEvents()
@@ -657,8 +654,7 @@ Public Class Setup
         'curpath is the path to extract the msp file
         Dim NameIndex As Integer
 
-        ' Splits on backslash only. For "x64\fix.msp", InStrRev gives 4, and Right of 11 - 4 = 7
-        ' characters is "fix.msp". A name with no backslash is returned unchanged.
+        ' Splits on backslash only. A name with no backslash is returned unchanged.
         NameIndex = InStrRev(curPath, "\")
         If Not NameIndex = 0 Then
             GetMSPName = Strings.Right(curPath, Len(curPath) - NameIndex)
